@@ -37,8 +37,8 @@ Partial Public Class ChooseSkin
         For Each SkinName In Skins
             FirstItem = New System.Windows.Forms.ListViewItem
             FirstItem.ImageIndex = 0
-            ' For a folder "Dark.v2" this yields "Dark"; this text is what SkinName reports.
-            FirstItem.Text = Path.GetFileNameWithoutExtension(SkinName)
+            ' The folder's whole name, "Dark.v2" included; this text is what SkinName reports.
+            FirstItem.Text = Path.GetFileName(SkinName)
             FirstItem.SubItems.Add(Path.GetFullPath(SkinName))
             lstSkins.Items.Add(FirstItem)
         Next

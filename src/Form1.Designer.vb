@@ -86,6 +86,7 @@ Partial Class Form1
         'Form1
         '
         Me.BackColor = System.Drawing.Color.Black
+        Me.ClientSize = New System.Drawing.Size(240, 268)
         Me.Controls.Add(Me.picHL)
         Me.Controls.Add(Me.lblOperator)
         Me.Controls.Add(Me.lblMem)

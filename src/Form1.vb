@@ -685,15 +685,15 @@ Public Class Form1
                 If sName <> CurSkin Then
                     ' just in case compare
                     CurSkin = sName
-                    CurSkinFile = SkinDir & sName & "\skin.ini"
+                    CurSkinFile = SkinDir & sName & "/skin.ini"
 
 
                     ' The old file is deleted first because FileMode.CreateNew fails when the file
                     ' exists. The file must be written before LoadGraphics, which reads the skin
                     ' name back from it.
-                    System.IO.File.Delete(strAppDir & "\config.ini")
+                    System.IO.File.Delete(strAppDir & "/config.ini")
                     Dim fs As New System.IO.FileStream( _
-                        strAppDir & "\config.ini", IO.FileMode.CreateNew)
+                        strAppDir & "/config.ini", IO.FileMode.CreateNew)
                     Dim sw As New System.IO.StreamWriter(fs)
                     ' The trailing ";" is needed because processIniString keeps only the text
                     ' before it. The "//" header line is skipped when read.
@@ -746,7 +746,7 @@ Public Class Form1
     Private Sub LoadGraphics()
         Me.WindowState = FormWindowState.Maximized
 
-        LoadCFG(strAppDir & "\config.ini")
+        LoadCFG(strAppDir & "/config.ini")
 
         ' are we in landscape or portrait mode?
         Dim t As Screentype
@@ -764,37 +764,37 @@ Public Class Form1
         ' grab the skin dependent variables and rect collections
         Select Case t
             Case Screentype.Portrait
-                b1 = New Bitmap(SkinDir & CurSkin & "\BG1_Prt.jpg")
-                b2 = New Bitmap(SkinDir & CurSkin & "\BG2_Prt.jpg")
-                b1_pressed = New Bitmap(SkinDir & CurSkin & "\BG1_Prt_pressed.jpg")
-                b2_pressed = New Bitmap(SkinDir & CurSkin & "\BG2_Prt_pressed.jpg")
+                b1 = New Bitmap(SkinDir & CurSkin & "/BG1_Prt.jpg")
+                b2 = New Bitmap(SkinDir & CurSkin & "/BG2_Prt.jpg")
+                b1_pressed = New Bitmap(SkinDir & CurSkin & "/BG1_Prt_pressed.jpg")
+                b2_pressed = New Bitmap(SkinDir & CurSkin & "/BG2_Prt_pressed.jpg")
                 KeyPadRect = rects.KPrt
                 DPadRect = rects.DPrt
 
             Case Screentype.Square
-                b1 = New Bitmap(SkinDir & CurSkin & "\BG1_Sqr.jpg")
-                b2 = New Bitmap(SkinDir & CurSkin & "\BG2_Sqr.jpg")
-                b1_pressed = New Bitmap(SkinDir & CurSkin & "\BG1_Sqr_pressed.jpg")
-                b2_pressed = New Bitmap(SkinDir & CurSkin & "\BG2_Sqr_pressed.jpg")
+                b1 = New Bitmap(SkinDir & CurSkin & "/BG1_Sqr.jpg")
+                b2 = New Bitmap(SkinDir & CurSkin & "/BG2_Sqr.jpg")
+                b1_pressed = New Bitmap(SkinDir & CurSkin & "/BG1_Sqr_pressed.jpg")
+                b2_pressed = New Bitmap(SkinDir & CurSkin & "/BG2_Sqr_pressed.jpg")
                 KeyPadRect = rects.KSqr
                 DPadRect = rects.DSqr
 
             Case Screentype.Landscape
-                b1 = New Bitmap(SkinDir & CurSkin & "\BG1_Lnd.jpg")
-                b2 = New Bitmap(SkinDir & CurSkin & "\BG2_Lnd.jpg")
-                b1_pressed = New Bitmap(SkinDir & CurSkin & "\BG1_Lnd_pressed.jpg")
-                b2_pressed = New Bitmap(SkinDir & CurSkin & "\BG2_Lnd_pressed.jpg")
+                b1 = New Bitmap(SkinDir & CurSkin & "/BG1_Lnd.jpg")
+                b2 = New Bitmap(SkinDir & CurSkin & "/BG2_Lnd.jpg")
+                b1_pressed = New Bitmap(SkinDir & CurSkin & "/BG1_Lnd_pressed.jpg")
+                b2_pressed = New Bitmap(SkinDir & CurSkin & "/BG2_Lnd_pressed.jpg")
                 KeyPadRect = rects.KLnd
                 DPadRect = rects.DLnd
 
         End Select
 
         'common vars
-        up_pressed = New Bitmap(SkinDir & CurSkin & "\up_pressed.bmp")
-        down_pressed = New Bitmap(SkinDir & CurSkin & "\down_pressed.bmp")
-        left_pressed = New Bitmap(SkinDir & CurSkin & "\left_pressed.bmp")
-        right_pressed = New Bitmap(SkinDir & CurSkin & "\right_pressed.bmp")
-        enter_pressed = New Bitmap(SkinDir & CurSkin & "\enter_pressed.bmp")
+        up_pressed = New Bitmap(SkinDir & CurSkin & "/up_pressed.bmp")
+        down_pressed = New Bitmap(SkinDir & CurSkin & "/down_pressed.bmp")
+        left_pressed = New Bitmap(SkinDir & CurSkin & "/left_pressed.bmp")
+        right_pressed = New Bitmap(SkinDir & CurSkin & "/right_pressed.bmp")
+        enter_pressed = New Bitmap(SkinDir & CurSkin & "/enter_pressed.bmp")
 
         PictureBox1.Size = b1.Size
         PictureBox1.Image = b1
@@ -810,13 +810,13 @@ Public Class Form1
 
     ''' <summary>
     ''' strAppDir and SkinDir must be set before LoadGraphics builds file paths from them. SkinDir
-    ''' ends in "\" so a skin name can be appended.
+    ''' ends in "/" so a skin name can be appended.
     ''' </summary>
     Private Sub Form1_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         'establish appdir as global
         'take out filename, keep directory
         strAppDir = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetModules()(0).FullyQualifiedName)
-        SkinDir = strAppDir & "\Skins\"
+        SkinDir = strAppDir & "/Skins/"
 
         LoadGraphics()
     End Sub
@@ -1219,19 +1219,19 @@ Public Class Form1
                         Select Case cfg.key.ToUpper
                             Case "CURRENT_SKIN"
                                 CurSkin = cfg.value
-                                CurSkinFile = SkinDir & CurSkin & "\skin.ini"
+                                CurSkinFile = SkinDir & CurSkin & "/skin.ini"
                                 If Not System.IO.File.Exists(CurSkinFile) Then
                                     ' the current skin doesn't exist, must load up the default
                                     MsgBox("Unable to locate the skin file," & vbCrLf & _
                                            CurSkinFile & ".", MsgBoxStyle.Critical, "Error")
                                     CurSkin = "Default"
-                                    CurSkinFile = SkinDir & CurSkin & "\skin.ini"
+                                    CurSkinFile = SkinDir & CurSkin & "/skin.ini"
                                     LoadINI(CurSkinFile)
                                 Else
                                     If Not LoadINI(CurSkinFile) Then
                                         ' there was a problem accessing it
                                         CurSkin = "Default"
-                                        CurSkinFile = SkinDir & CurSkin & "\skin.ini"
+                                        CurSkinFile = SkinDir & CurSkin & "/skin.ini"
                                         LoadINI(CurSkinFile)
                                     End If
                                 End If
@@ -1338,7 +1338,7 @@ Public Class Form1
                         End Select
                     End If
                 End While
-                lblDisplay.Font = New Font(fntName, 15.75! _
+                lblDisplay.Font = New Font(fntName, CSng(fntSize) _
                     , FontStyle)
                 lblDisplay.ForeColor = FontColor
                 Me.BackColor = BackColor
