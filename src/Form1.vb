@@ -212,15 +212,15 @@ Public Class Form1
         ' If current entry is an operator then replace the preceding 
         ' operator with this one.
         If mLastInput = Operation.Operand Then
-            ' reset display
+            ' reset display; the cleared entry stays the operand, so "3 + 4 CE =" gives 3 + 0
             CalcField = "0"
             UpdateDisplay()
         ElseIf mLastInput = Operation.Operator Then
             mOpFlag = mOpPrev
+            ' Marked CE so the next digit starts a new number and the next operator does not
+            ' count a new operand.
+            mLastInput = Operation.CE
         End If
-        ' Marked CE so the next digit starts a new number and the next operator does not count a
-        ' new operand.
-        mLastInput = Operation.CE
     End Sub
 
     ''' <summary>
@@ -671,7 +671,7 @@ Public Class Form1
 
     ''' <summary>
     ''' Opens ChooseSkin and saves and reloads only when a different skin was picked. Any exception
-    ''' is caught silently.
+    ''' is shown in a message.
     ''' </summary>
     Private Sub ShowAbout()
         picHL.Visible = False
@@ -709,6 +709,7 @@ Public Class Form1
             End If
             mDlg.Dispose()
         Catch ex As Exception
+            MsgBox("Unable to load the skin. System returned:" & vbCrLf & ex.Message, MsgBoxStyle.Critical, "Error")
         End Try
     End Sub
 

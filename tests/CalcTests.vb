@@ -219,6 +219,8 @@ Public Class CalcTests
         f.TypeIn("7") : f.Press(Keys.Up) : f.TypeIn("8") : f.Press(Keys.Left) : Shifted(f, byTap, Keys.D4, 0, 1)
         f.TypeIn("2") : f.Press(Keys.Enter)
         Assert.Equal("17.", f.lblDisplay.Text)
+        f.TypeIn("7") : f.Press(Keys.Up) : f.TypeIn("8") : Shifted(f, byTap, Keys.D4, 0, 1) : f.Press(Keys.Enter)
+        Assert.Equal("7.", f.lblDisplay.Text)
         Shifted(f, byTap, Keys.D1, 0, 0)
         Assert.Equal("0.", f.lblDisplay.Text)
         Assert.Equal("", f.lblOperator.Text)
