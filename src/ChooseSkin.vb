@@ -24,23 +24,21 @@ Partial Public Class ChooseSkin
 #Region " Private Subs "
 
     Private Sub LoadSkins(ByVal SkinPath As String)
-        ' This local shadows the Shared SkinName, so listing skins never changes the reported
-        ' choice.
-        Dim SkinName As String
+        Dim SkinFolder As String
         Dim Skins() As String
-        Dim FirstItem As System.Windows.Forms.ListViewItem
+        Dim SkinItem As System.Windows.Forms.ListViewItem
 
         Skins = Directory.GetDirectories(SkinPath)
 
         lstSkins.BeginUpdate()
 
-        For Each SkinName In Skins
-            FirstItem = New System.Windows.Forms.ListViewItem
-            FirstItem.ImageIndex = 0
+        For Each SkinFolder In Skins
+            SkinItem = New System.Windows.Forms.ListViewItem
+            SkinItem.ImageIndex = 0
             ' The folder's whole name, "Dark.v2" included; this text is what SkinName reports.
-            FirstItem.Text = Path.GetFileName(SkinName)
-            FirstItem.SubItems.Add(Path.GetFullPath(SkinName))
-            lstSkins.Items.Add(FirstItem)
+            SkinItem.Text = Path.GetFileName(SkinFolder)
+            SkinItem.SubItems.Add(Path.GetFullPath(SkinFolder))
+            lstSkins.Items.Add(SkinItem)
         Next
 
         lstSkins.EndUpdate()
