@@ -1275,12 +1275,10 @@ Public Class Form1
     ''' <summary>
     ''' Expects "x,y,width,height".
     ''' </summary>
-    Private Function ConvertToRect(ByVal RGBstring As String) As Rectangle
-        Dim rgbsplit() As String
-        Dim sRect As Rectangle
-        rgbsplit = RGBstring.Split(",")
-        sRect = New Rectangle(CInt(rgbsplit(0)), CInt(rgbsplit(1)), CInt(rgbsplit(2)), CInt(rgbsplit(3)))
-        ConvertToRect = sRect
+    Private Function ConvertToRect(ByVal RectString As String) As Rectangle
+        Dim rectsplit() As String
+        rectsplit = RectString.Split(",")
+        ConvertToRect = New Rectangle(CInt(rectsplit(0)), CInt(rectsplit(1)), CInt(rectsplit(2)), CInt(rectsplit(3)))
     End Function
 
 
