@@ -43,7 +43,7 @@ Partial Class Form1
         '
         'lblDisplay
         '
-        Me.lblDisplay.Font = New System.Drawing.Font("Nina", 15.75!, CType(System.Drawing.FontStyle.Bold, System.Drawing.FontStyle))
+        Me.lblDisplay.Font = New System.Drawing.Font("Nina", 15.75!, System.Drawing.FontStyle.Bold)
         Me.lblDisplay.ForeColor = System.Drawing.Color.White
         Me.lblDisplay.Location = New System.Drawing.Point(5, 10)
         Me.lblDisplay.Size = New System.Drawing.Size(144, 38)

@@ -194,7 +194,7 @@ Public Class Form1
             Else
                 strEdit = "0"
             End If
-            If strEdit = "-" Then strEdit = "0"
+            If strEdit = mMinus Then strEdit = "0"
 
             CalcField = strEdit
             UpdateDisplay()
@@ -596,7 +596,7 @@ Public Class Form1
     ''' <summary>
     ''' Uses the same cells GetDPadIndex returns, so keys and taps highlight the same area.
     ''' </summary>
-    Private Sub SimulateDpadMousedown(ByVal action As String)
+    Private Sub SimulateDPadMousedown(ByVal action As String)
         Select Case action
             Case "+"
                 ResizeDpadHL(1, 0)
